@@ -3,7 +3,6 @@ Imports POSMySQL.POSControl
 
 Namespace ClsWebInventory
     Public Class Shop_Data
-        Public ShopID As Integer
         Public ProductLevelName As String
     End Class
 

@@ -3,7 +3,7 @@ Imports POSMySQL.POSControl
 
 Namespace POSInventoryPOROModule
     Public Class Document_Data
-        Public DocumentID, ShopID, DocumentType, DocumentStatus, VendorID, TermOfPayment, CreditDay As Integer
+        Public DocumentType, DocumentStatus, VendorID, TermOfPayment, CreditDay As Integer
         Public DocumentInventoryID, DocumentToInventoryID, DocumentFromInventoryID, RefDocumentID, RefShopID As Integer
         Public InsertStaffID, UpdateStaffID, ApproveDocStaffID, CancelStaffID As Integer
         Public DocumentTypeName, DocumentNumber, DocumentRefNumber, InvoiceRef, DocumentNote As String
