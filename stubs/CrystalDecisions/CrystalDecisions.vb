@@ -55,7 +55,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
             Dim widths As New StringBuilder
             Dim names As New StringBuilder
             For c As Integer = 32 To 251
-                widths.Append(If(c > 160 AndAlso (c = &HD1 OrElse (c >= &HD4 AndAlso c <= &HDA) OrElse (c >= &HE7 AndAlso c <= &HEE)), "0 ", "550 "))
+                widths.Append(If(c = &HD1 OrElse (c >= &HD4 AndAlso c <= &HDA) OrElse (c >= &HE7 AndAlso c <= &HEE), "0 ", "550 "))
                 If c > 160 Then names.Append("/uni0E" & (c - &HA0).ToString("X2"))
             Next
             Dim objects As New List(Of String) From {"<</Type/Catalog/Pages 2 0 R>>", "",
