@@ -71,11 +71,16 @@ Partial Class Inventory_Report_CRReportReceivePurchase
             If LoadNewDocument(CInt(Request.QueryString("DocumentShopID")), CInt(Request.QueryString("DocumentID")), 0, 0, sh_ProductLevelShowName) = True Then
                 Dim ds As DataSet = GenarateDataset()
                 Dim rpDocument As New CrystalDecisions.CrystalReports.Engine.ReportDocument
-                crPath = SetCrystalReporPrintFileName()
-                CrReport.Visible = False
-                rpDocument.Load(crPath)
-                rpDocument.SetDataSource(ds)
-                rpDocument.ExportToHttpResponse(ExportFormatType.PortableDocFormat, Response, False, "Document")
+                Try
+                    crPath = SetCrystalReporPrintFileName()
+                    CrReport.Visible = False
+                    rpDocument.Load(crPath)
+                    rpDocument.SetDataSource(ds)
+                    rpDocument.ExportToHttpResponse(ExportFormatType.PortableDocFormat, Response, False, "Document")
+                Finally
+                    rpDocument.Close()
+                    rpDocument.Dispose()
+                End Try
             End If
 
         Catch ex As Exception

@@ -38,6 +38,16 @@ Namespace CrystalDecisions.CrystalReports.Engine
             response.End()
         End Sub
 
+        ' This stand-in holds no engine handle or temporary file: closing lets go of the template and data.
+        Public Sub Close()
+            fileName = Nothing
+            data = Nothing
+        End Sub
+
+        Public Sub Dispose()
+            Close()
+        End Sub
+
         ' Lines of text: the template's name, then each table's name and each row's "column: value".
         Private Function ToPdf() As String
             Dim lines As New List(Of String) From {"Report: " & fileName}
