@@ -95,31 +95,31 @@ Partial Class Inventory_Report_CRReportReceivePurchase
         Else
             docData = docROCompareData.MainDocument
         End If
-        Dim crpower As String = objInv.GetPrintDocumentFormFileNameFromDocumentTypeProperty(docData.DocumentType, langID)
+        Dim reportFileName As String = objInv.GetPrintDocumentFormFileNameFromDocumentTypeProperty(docData.DocumentType, langID)
 
-        If crpower = "" Then
+        If reportFileName = "" Then
             If isUseCompoareForm = 0 Then
                 Select Case langID
                     Case 1
-                        crpower = "CRReceivePurchase-EN.rpt"
+                        reportFileName = "CRReceivePurchase-EN.rpt"
                     Case 2
-                        crpower = "CRReceivePurchase-TH.rpt"
+                        reportFileName = "CRReceivePurchase-TH.rpt"
                     Case Else
-                        crpower = "CRReceivePurchase-TH.rpt"
+                        reportFileName = "CRReceivePurchase-TH.rpt"
                 End Select
             Else
                 Select Case langID
                     Case 1
-                        crpower = "CRReceivePurchase_Compare-EN.rpt"
+                        reportFileName = "CRReceivePurchase_Compare-EN.rpt"
                     Case 2
-                        crpower = "CRReceivePurchase_Compare-TH.rpt"
+                        reportFileName = "CRReceivePurchase_Compare-TH.rpt"
                     Case Else
-                        crpower = "CRReceivePurchase_Compare-TH.rpt"
+                        reportFileName = "CRReceivePurchase_Compare-TH.rpt"
                 End Select
             End If
 
         End If
-        Dim tempPath As String = Server.MapPath("..\Report\" & crpower)
+        Dim tempPath As String = Server.MapPath("..\Report\" & reportFileName)
         Return tempPath
     End Function
     Public Function LoadNewDocument(ByVal ShopID As Integer, ByVal DocID As Integer, ByVal oldShopID As Integer, ByVal oldDocID As Integer, ByRef resultText As String) As Boolean
