@@ -119,8 +119,7 @@ Partial Class Inventory_Report_CRReportReceivePurchase
             End If
 
         End If
-        Dim tempPath As String = Server.MapPath("..\Report\" & reportFileName)
-        Return tempPath
+        Return Server.MapPath("..\Report\" & reportFileName)
     End Function
     Public Function LoadNewDocument(ByVal ShopID As Integer, ByVal DocID As Integer, ByVal oldShopID As Integer, ByVal oldDocID As Integer, ByRef resultText As String) As Boolean
         Dim chk As Boolean
@@ -218,7 +217,7 @@ Partial Class Inventory_Report_CRReportReceivePurchase
             nRowH("VendorCode") = venData.VendorCode
             nRowH("VendorName") = venData.VendorName
 
-            vendorAddress &= "" & venData.VendorAddress1.Replace(";", " ") & venData.VendorAddress2.Replace(";", " ")
+            vendorAddress &= venData.VendorAddress1.Replace(";", " ") & venData.VendorAddress2.Replace(";", " ")
             vendorAddress += "  " & venData.VendorCity.Replace(";", " ")
             vendorAddress += "  " & venData.VendorProvinceName.Replace(";", " ")
             vendorAddress += "  " & venData.VendorZipCode.Replace(";", " ")
@@ -316,8 +315,8 @@ Partial Class Inventory_Report_CRReportReceivePurchase
             For i As Integer = 0 To doc.DocDetailList.Count - 1
                 Dim nRowD As DataRow = dtDetail.NewRow
                 nRowD("No") = i + 1
-                nRowD("MaterialCode") = doc.DocDetailList(i).MaterialCode.ToString
-                nRowD("MaterialName") = doc.DocDetailList(i).MaterialName.ToString
+                nRowD("MaterialCode") = doc.DocDetailList(i).MaterialCode
+                nRowD("MaterialName") = doc.DocDetailList(i).MaterialName
                 nRowD("Amount") = doc.DocDetailList(i).Amount
                 If isUseCompoareForm = 0 Then
                     nRowD("POAmount") = doc.DocDetailList(i).Amount
@@ -325,7 +324,7 @@ Partial Class Inventory_Report_CRReportReceivePurchase
                     nRowD("POAmount") = docROCompareData.CompareWithMaterialList(i).OriginalDisplayAmount
                 End If
                 nRowD("PricePerUnit") = doc.DocDetailList(i).PricePerUnit
-                nRowD("UnitName") = doc.DocDetailList(i).UnitName.ToString
+                nRowD("UnitName") = doc.DocDetailList(i).UnitName
                 nRowD("MaterialDiscount") = doc.DocDetailList(i).MaterialDiscount
                 nRowD("MaterialVAT") = doc.DocDetailList(i).MaterialVAT
                 Select Case doc.DocDetailList(i).MaterialVATType
